@@ -1,0 +1,19 @@
+Partial Class clsDrawPlayer
+
+    Private Sub InitializeComponent()
+        Me.SuspendLayout()
+        '
+        'List1
+        '
+        Me.List1.Size = New System.Drawing.Size(637, 454)
+        '
+        'clsDrawPlayer
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(7.0!, 17.0!)
+        Me.ClientSize = New System.Drawing.Size(637, 454)
+        Me.Name = "clsDrawPlayer"
+        Me.ResumeLayout(False)
+
+    End Sub
+
+End Class
