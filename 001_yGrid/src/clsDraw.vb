@@ -12,7 +12,7 @@ Imports iRacingSdkWrapper
 Public Class clsDraw
 	Public Event ResetConnection()
 	Private LastWarningUpdate As DateTime
-	Private fSpeed As New frmSpeedLimit
+	Private fSpeed As New clsDrawPitSpeed
 	Private fWarning As New frmWarning
 	Private fYAML As New clsDrawYaml("YAML", GridBGColour, {"Raw YAML"})
 	Private fRelative As New clsDrawRelative("Relative", GridBGColour, {"Pos", "Num", "Name", "Gap", "Dist", "Speed", "IR", "Lic", "Status", "Last", "YF"})
@@ -122,7 +122,7 @@ Public Class clsDraw
 	End Sub
 
 	Sub UpdateSpeedLimit()
-		fSpeed.Redraw()
+		fSpeed.Update()
 	End Sub
 
 	''' <summary>
@@ -227,7 +227,7 @@ Public Class clsDraw
 	End Sub
 
 	Sub ShowSpeedLimit()
-		fSpeed.ShowAndRestore()
+		fSpeed.Show()
 	End Sub
 
 	Sub showYellow()
@@ -239,7 +239,7 @@ Public Class clsDraw
 	''' </summary>
 	Sub HideVisible()
 		If fWarning.Visible Then fWarning.Visible = False
-		fSpeed.HideIfVisible()
+		fSpeed.HideVisible()
 		If fTrack.Visible Then fTrack.Visible = False
 		If fPlayer.Visible Then fPlayer.Visible = False
 		fTiming.HideIfVisible()

@@ -84,8 +84,8 @@ Public Class clsDrawEntries
 
 
         Dim cellClassBestLapTime As clsCell = CreateEntryRow.AddCell("")
-        ' Empty trailing cell keeps the row at nine cells to match the header.
-        CreateEntryRow.AddCell("")
+        ' The trailing EST cell makes the row's nine cells match the header.
+        Dim cellEST As clsCell = CreateEntryRow.AddCell("")
 
         cellTrackStatus.Text = TrackStatus(Driver)
 
@@ -163,7 +163,7 @@ Public Class clsDrawEntries
         End If
 
         If Driver.IsDriving Then
-            cellClassBestLapTime.Text = SecondsToMMSSm(Driver.CarClassEstLapTime)
+            cellEST.Text = SecondsToMMSSm(Driver.CarClassEstLapTime)
         End If
 
 

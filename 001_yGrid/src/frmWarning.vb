@@ -47,7 +47,7 @@ Public Class frmWarning
 
     End Sub
 
-    Private Sub lblDistance_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub lblDistance_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lblDistance.MouseDown
         cFormSubs.StartMove(Me)
     End Sub
 
@@ -55,7 +55,7 @@ Public Class frmWarning
 
     End Sub
 
-    Private Sub lblTheirSpeed_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub lblTheirSpeed_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lblTheirSpeed.MouseDown
         cFormSubs.StartMove(Me)
     End Sub
 

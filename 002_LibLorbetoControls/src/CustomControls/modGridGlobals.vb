@@ -16,6 +16,11 @@ Public Module modGridGlobals
         Left = 1
         Right = 2
         Center = 3
+        ' yGrid's names for the same alignments.
+        hCentre = Center
+        MiddleCentre = Center
+        MiddleLeft = Left
+        MiddleRight = Right
     End Enum
 
 End Module
