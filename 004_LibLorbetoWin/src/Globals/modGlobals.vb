@@ -48,10 +48,15 @@ Namespace Globals
 
     Public Class clsFile
         ''' <summary>
-        ''' Opens a file with the program the system has for it.
+        ''' Opens a file or address with the program the system has for it: through the shell on
+        ''' Windows, through xdg-open elsewhere (Mono's shell runs the file itself).
         ''' </summary>
         Public Sub RunFile(Path As String)
-            Process.Start(New ProcessStartInfo(Path) With {.UseShellExecute = True})
+            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                Process.Start("xdg-open", """" & Path & """")
+            Else
+                Process.Start(New ProcessStartInfo(Path) With {.UseShellExecute = True})
+            End If
         End Sub
     End Class
 

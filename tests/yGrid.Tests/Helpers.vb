@@ -1,0 +1,153 @@
+Imports System.IO
+Imports System.Reflection
+Imports LibLorbetoControls.CustomControls
+Imports LibLorbetoWin.Globals
+
+' Forms and the wrapper's timer live on the test's thread and share the program's globals, so the
+' tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Module Helpers
+
+    Public ReadOnly RepoRoot As String = FindRepoRoot(AppDomain.CurrentDomain.BaseDirectory)
+
+    Private Function FindRepoRoot(Folder As String) As String
+        Do Until File.Exists(Path.Combine(Folder, "yGrid.sln"))
+            Folder = Path.GetDirectoryName(Folder.TrimEnd(Path.DirectorySeparatorChar))
+        Loop
+        Return Folder
+    End Function
+
+    ''' <summary>
+    ''' Runs the message loop until Condition holds or Seconds have passed; answers Condition.
+    ''' </summary>
+    Public Function Pump(Condition As Func(Of Boolean), Optional Seconds As Double = 20) As Boolean
+        Dim Deadline As DateTime = Now.AddSeconds(Seconds)
+        Do
+            Application.DoEvents()
+            If Condition() Then Return True
+            Threading.Thread.Sleep(20)
+        Loop While Now < Deadline
+        Return Condition()
+    End Function
+
+    ''' <summary>
+    ''' A new, empty home for the program's data folder (XDG_CONFIG_HOME under Mono), holding only
+    ''' the ini given; answers the data folder.
+    ''' </summary>
+    Public Function NewDataFolder(Ini As String, Optional Program As String = Nothing) As String
+        Dim Home As String = Path.Combine(Path.GetTempPath, "ygrid-tests-" & Guid.NewGuid.ToString("N"))
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Home)
+        Dim DataFolder As String = Path.Combine(Home, If(Program, ExeRoot))
+        Directory.CreateDirectory(DataFolder)
+        File.WriteAllText(Path.Combine(DataFolder, If(Program, ExeRoot) & ".ini"), Ini)
+        Return DataFolder
+    End Function
+
+    ''' <summary>
+    ''' A copy of stubs/sim that a test may change.
+    ''' </summary>
+    Public Function CopyOfSim() As String
+        Dim Folder As String = Path.Combine(Path.GetTempPath, "ygrid-sim-" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(Folder)
+        For Each SimFile As String In Directory.GetFiles(Path.Combine(RepoRoot, "stubs", "sim"))
+            File.Copy(SimFile, Path.Combine(Folder, Path.GetFileName(SimFile)))
+        Next
+        Return Folder
+    End Function
+
+    ''' <summary>
+    ''' Opens yGrid's main window over the simulator's stand-in, with ten updates a second so that
+    ''' the frames come quickly.
+    ''' </summary>
+    Public Function OpenMain(Optional Sim As String = Nothing, Optional Ini As String = "UpdatesPerSec=10") As frmMain
+        Environment.SetEnvironmentVariable("IRSDK_STANDIN_DIR", If(Sim, Path.Combine(RepoRoot, "stubs", "sim")))
+        NewDataFolder(Ini)
+        Dim Main As New frmMain
+        Main.Show()
+        Application.DoEvents()
+        Return Main
+    End Function
+
+    Public Sub ClickStart(Main As frmMain)
+        CType(Main.Controls("startButton"), Button).PerformClick()
+    End Sub
+
+    ''' <summary>
+    ''' Opens the main window and presses Start.
+    ''' </summary>
+    Public Function StartMain(Optional Sim As String = Nothing) As frmMain
+        Dim Main As frmMain = OpenMain(Sim)
+        ClickStart(Main)
+        Return Main
+    End Function
+
+    ''' <summary>
+    ''' The part of type T that Owner keeps in a field, such as frmMain's clsDraw or its overlays.
+    ''' </summary>
+    Public Function Part(Of T)(Owner As Object) As T
+        Return Owner.GetType.GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).First(Function(F) GetType(T).IsAssignableFrom(F.FieldType)).GetValue(Owner)
+    End Function
+
+    Public Function Overlay(Of T)(Main As frmMain) As T
+        Return Part(Of T)(Part(Of clsDraw)(Main))
+    End Function
+
+    Public Function Texts(Row As clsRow) As String()
+        Return Row.Cells.Select(Function(Cell) Cell.Text).ToArray
+    End Function
+
+    Public Function Column(List As ListControl, Index As Integer) As String()
+        Return List.Select(Function(Row) Row.Cells(Index).Text).ToArray
+    End Function
+
+    ''' <summary>
+    ''' Runs Action, which opens a modal dialog; Handler gets the first visible form of type T to
+    ''' read and close it.
+    ''' </summary>
+    Public Sub WhenShown(Of T As Form)(Action As Action, Handler As Action(Of T))
+        Dim Watch As New Timer With {.Interval = 100}
+        AddHandler Watch.Tick, Sub()
+                                   Dim Shown As T = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(F) F.Visible)
+                                   If Shown Is Nothing Then Exit Sub
+                                   Watch.Stop()
+                                   Handler(Shown)
+                               End Sub
+        Watch.Start()
+        Action()
+        Watch.Stop()
+    End Sub
+
+    ''' <summary>
+    ''' A plain static server for a folder on 127.0.0.1 (python3's http.server), stopped on Dispose.
+    ''' </summary>
+    Public Class StaticServer
+        Implements IDisposable
+
+        Public ReadOnly Address As String
+        Private ReadOnly Server As Process
+
+        Public Sub New(Folder As String)
+            Dim Listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            Listener.Start()
+            Dim Port As Integer = CType(Listener.LocalEndpoint, Net.IPEndPoint).Port
+            Listener.Stop()
+            Server = Process.Start(New ProcessStartInfo("python3", $"-m http.server --bind 127.0.0.1 {Port} --directory ""{Folder}""") With {.UseShellExecute = False, .RedirectStandardError = True})
+            Address = $"http://127.0.0.1:{Port}/"
+            Pump(Function()
+                     Try
+                         Using Client As New Net.Sockets.TcpClient("127.0.0.1", Port)
+                             Return True
+                         End Using
+                     Catch
+                         Return False
+                     End Try
+                 End Function, 10)
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Server.Kill()
+        End Sub
+    End Class
+
+End Module
