@@ -78,6 +78,7 @@ Public Class frmWindow
 
     Public Sub DrawGrid()
         List1.DrawGrid()
+        FitToRows()
     End Sub
 
     Public Sub SetListFont(NewFont As Font)
@@ -105,7 +106,7 @@ Public Class frmWindow
     Public Sub ShowAndRestore()
         If Visible Then Exit Sub
         Visible = True
-        If cSettingsW.IsSettingPresent(mvarFormName & "WindowTop") Then cSettingsW.ReadWindowSettings(mvarFormName, Me, False)
+        If cSettingsW.IsSettingPresent(mvarFormName & "WindowTop") Then cSettingsW.ReadWindowSettings(mvarFormName, Me, True)
     End Sub
 
     ''' <summary>
@@ -134,16 +135,26 @@ Public Class frmWindow
         cFormSubs.StartMove(Me)
     End Sub
 
+    Private mvarFitWidth As Integer
+
     ''' <summary>
-    ''' A borderless window takes the width the list asks for and the height of its header and rows.
-    ''' Rows are the font's height apart and their Bounds two pixels taller; the header is one row
-    ''' and three pixels.
+    ''' The list asks a borderless window for the width its columns need.
     ''' </summary>
     Private Sub List1_FrameFit(Height As Integer, Width As Integer) Handles List1.FrameFit
+        mvarFitWidth = Width
+        FitToRows()
+    End Sub
+
+    ''' <summary>
+    ''' A borderless window takes the width its list asked for and the height of its header and
+    ''' drawn rows: rows are the font's height apart and their Bounds two pixels taller; the header
+    ''' is one row and three pixels.
+    ''' </summary>
+    Private Sub FitToRows()
         If FormBorderStyle <> FormBorderStyle.None OrElse List1.Count = 0 OrElse List1.Row(0).Bounds.Height = 0 Then Exit Sub
         Dim RowHeight As Integer = List1.Row(0).Bounds.Height - 2
         Dim HeaderHeight As Integer = If(List1.ColCount > 0, RowHeight + 3, 0)
-        ClientSize = New Size(Width, HeaderHeight + List1.Count * RowHeight + 2)
+        ClientSize = New Size(If(mvarFitWidth > 0, mvarFitWidth, ClientSize.Width), HeaderHeight + List1.Count * RowHeight + 2)
     End Sub
 
 End Class

@@ -53,10 +53,13 @@ Public Class SdkWrapper
         mvarTimer.Start()
     End Sub
 
+    ''' <summary>
+    ''' Stops reading; the connection ends with it, without a Disconnected event.
+    ''' </summary>
     Public Sub [Stop]()
         mvarTimer.Stop()
         _IsRunning = False
-        SetConnected(False)
+        _IsConnected = False
     End Sub
 
     Public Sub RequestSessionInfoUpdate()

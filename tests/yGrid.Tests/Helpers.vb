@@ -57,17 +57,34 @@ Public Module Helpers
     End Function
 
     ''' <summary>
-    ''' Opens yGrid's main window over the simulator's stand-in, with ten updates a second so that
-    ''' the frames come quickly.
+    ''' Opens yGrid's main window over the simulator's stand-in. The stand-in plays its frames five
+    ''' times as fast as yGrid reckons them (two a second), so that a test waits less.
     ''' </summary>
-    Public Function OpenMain(Optional Sim As String = Nothing, Optional Ini As String = "UpdatesPerSec=10") As frmMain
+    Public Function OpenMain(Optional Sim As String = Nothing, Optional Ini As String = "") As frmMain
         Environment.SetEnvironmentVariable("IRSDK_STANDIN_DIR", If(Sim, Path.Combine(RepoRoot, "stubs", "sim")))
         NewDataFolder(Ini)
-        Dim Main As New frmMain
-        Main.Show()
+        OpenedMain = New frmMain
+        OpenedMain.Show()
         Application.DoEvents()
-        Return Main
+        Part(Of iRacingSdkWrapper.SdkWrapper)(OpenedMain).TelemetryUpdateFrequency = 10
+        Return OpenedMain
     End Function
+
+    Private OpenedMain As frmMain
+
+    ''' <summary>
+    ''' Stops the last main window's connection and timers and closes its windows without quitting
+    ''' (yGrid's own Quit ends the process).
+    ''' </summary>
+    Public Sub CloseMain()
+        If OpenedMain Is Nothing Then Exit Sub
+        Part(Of iRacingSdkWrapper.SdkWrapper)(OpenedMain).Stop()
+        Part(Of Timer)(OpenedMain).Stop()
+        For Each Shown As Form In Application.OpenForms.Cast(Of Form).ToList
+            Shown.Dispose()
+        Next
+        OpenedMain = Nothing
+    End Sub
 
     Public Sub ClickStart(Main As frmMain)
         CType(Main.Controls("startButton"), Button).PerformClick()
@@ -108,7 +125,7 @@ Public Module Helpers
     Public Sub WhenShown(Of T As Form)(Action As Action, Handler As Action(Of T))
         Dim Watch As New Timer With {.Interval = 100}
         AddHandler Watch.Tick, Sub()
-                                   Dim Shown As T = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(F) F.Visible)
+                                   Dim Shown As T = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(F) F.Visible And F.Modal)
                                    If Shown Is Nothing Then Exit Sub
                                    Watch.Stop()
                                    Handler(Shown)
@@ -151,3 +168,74 @@ Public Module Helpers
     End Class
 
 End Module
+
+''' <summary>
+''' yGrid.exe run under Mono as a user runs it, over stubs/sim, and driven with xdotool.
+''' </summary>
+Public Class UserSession
+
+    Public ReadOnly Home As String = Path.Combine(Path.GetTempPath, "ygrid-user-" & Guid.NewGuid.ToString("N"))
+    Public App As Process
+    Public MainWindow As String
+
+    Public ReadOnly Property IniFile As String
+        Get
+            Return Path.Combine(Home, "yGrid", "yGrid.ini")
+        End Get
+    End Property
+
+    Public Shared Function XDo(Args As String) As String
+        Dim Tool As Process = Process.Start(New ProcessStartInfo("timeout", "20 xdotool " & Args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim Output As String = Tool.StandardOutput.ReadToEnd
+        Tool.WaitForExit()
+        Return Output.Trim
+    End Function
+
+    ''' <summary>
+    ''' Starts yGrid and presses its Start button (the middle of the main window).
+    ''' </summary>
+    Public Sub StartYGrid()
+        Dim Info As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "yGrid.exe") & """") With {.UseShellExecute = False}
+        Info.EnvironmentVariables("XDG_CONFIG_HOME") = Home
+        Info.EnvironmentVariables("IRSDK_STANDIN_DIR") = Path.Combine(RepoRoot, "stubs", "sim")
+        App = Process.Start(Info)
+        MainWindow = WaitForWindow("yGrid by Lorbeto Software")
+        Threading.Thread.Sleep(1000)
+        Dim Size As Rectangle = Place(MainWindow)
+        XDo($"mousemove --window {MainWindow} {Size.Width * 49 \ 100} {Size.Height * 48 \ 100} click 1")
+    End Sub
+
+    Public Function WaitForWindow(Title As String) As String
+        Return XDo($"search --sync --pid {App.Id} --name ""^{Title}$""").Split(ControlChars.Lf).First
+    End Function
+
+    ''' <summary>
+    ''' The window's place once it has stayed the same for a second (Mono places a new window after
+    ''' mapping it).
+    ''' </summary>
+    Public Function SettledPlace(Window As String) As Rectangle
+        Dim Last As Rectangle = Place(Window)
+        Do
+            Threading.Thread.Sleep(1000)
+            Dim Now As Rectangle = Place(Window)
+            If Now = Last Then Return Now
+            Last = Now
+        Loop
+    End Function
+
+    Public Function Place(Window As String) As Rectangle
+        Dim Values As Dictionary(Of String, Integer) = XDo("getwindowgeometry --shell " & Window).Split(ControlChars.Lf).Select(Function(Line) Line.Split("="c)).ToDictionary(Function(Pair) Pair(0), Function(Pair) CInt(Pair(1)))
+        Return New Rectangle(Values("X"), Values("Y"), Values("WIDTH"), Values("HEIGHT"))
+    End Function
+
+    ''' <summary>
+    ''' File > Quit, and waits for yGrid to end.
+    ''' </summary>
+    Public Function Quit() As Boolean
+        XDo($"mousemove --window {MainWindow} 20 12 click 1")
+        Threading.Thread.Sleep(700)
+        XDo($"mousemove --window {MainWindow} 30 40 click 1")
+        Return App.WaitForExit(15000)
+    End Function
+
+End Class

@@ -18,7 +18,7 @@ Public Class LibLorbetoWinTests
         Assert.False(cSettingsW.IsSettingPresent("frmTestWindowTop"))
         cSettings.LoadSettings(SettingsFile)
         Dim Restored As New Form
-        cSettingsW.ReadWindowSettings("frmTest", Restored, False)
+        cSettingsW.ReadWindowSettings("frmTest", Restored, True)
 
         Assert.Equal(11, cSettings.sGet("AppFontSize", 9))
         Assert.False(cSettings.sGet("UseRelative", True))

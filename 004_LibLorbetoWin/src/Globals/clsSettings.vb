@@ -62,12 +62,12 @@ Namespace Globals
         End Sub
 
         ''' <summary>
-        ''' Puts the window back where it was stored; its size too unless PositionOnly.
+        ''' Puts the window back where it was stored, and to its stored size with RestoreSize.
         ''' </summary>
-        Public Sub ReadWindowSettings(Name As String, Form As Form, PositionOnly As Boolean)
+        Public Sub ReadWindowSettings(Name As String, Form As Form, RestoreSize As Boolean)
             Form.StartPosition = FormStartPosition.Manual
             Form.Location = New Point(modGlobals.cSettings.sGet(Name & "WindowLeft", Form.Left), modGlobals.cSettings.sGet(Name & "WindowTop", Form.Top))
-            If Not PositionOnly Then Form.Size = New Size(modGlobals.cSettings.sGet(Name & "WindowWidth", Form.Width), modGlobals.cSettings.sGet(Name & "WindowHeight", Form.Height))
+            If RestoreSize Then Form.Size = New Size(modGlobals.cSettings.sGet(Name & "WindowWidth", Form.Width), modGlobals.cSettings.sGet(Name & "WindowHeight", Form.Height))
         End Sub
 
         Public Function IsSettingPresent(Key As String) As Boolean
