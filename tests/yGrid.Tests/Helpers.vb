@@ -194,7 +194,11 @@ Public Class UserSession
     ''' <summary>
     ''' Starts yGrid and presses its Start button (the middle of the main window).
     ''' </summary>
-    Public Sub StartYGrid()
+    Public Sub StartYGrid(Optional Ini As String = Nothing)
+        If Ini IsNot Nothing Then
+            Directory.CreateDirectory(Path.GetDirectoryName(IniFile))
+            File.WriteAllText(IniFile, Ini)
+        End If
         Dim Info As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "yGrid.exe") & """") With {.UseShellExecute = False}
         Info.EnvironmentVariables("XDG_CONFIG_HOME") = Home
         Info.EnvironmentVariables("IRSDK_STANDIN_DIR") = Path.Combine(RepoRoot, "stubs", "sim")

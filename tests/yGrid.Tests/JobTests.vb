@@ -296,9 +296,10 @@ Public Class UserJobTests
     <Fact>
     Public Sub ADraggedOverlayComesBackWhereItWasLeft()
         Dim User As New UserSession
-        User.StartYGrid()
+        User.StartYGrid("PlayerWindowLeft=300" & vbLf & "PlayerWindowTop=400")
         Dim Player As String = User.WaitForWindow("Player")
         Dim Before As Rectangle = User.SettledPlace(Player)
+        Assert.Equal(New Point(300, 400), Before.Location)
 
         UserSession.XDo($"windowraise {Player} mousemove --window {Player} 30 8 mousedown 1 sleep 0.3 mousemove_relative 40 40 sleep 0.3 mousemove_relative 60 80 sleep 0.5 mouseup 1")
         Threading.Thread.Sleep(1000)
