@@ -210,7 +210,7 @@ Public Class UserSession
     End Sub
 
     Public Function WaitForWindow(Title As String) As String
-        Return XDo($"search --sync --pid {App.Id} --name ""^{Title}$""").Split(ControlChars.Lf).First
+        Return XDo($"search --sync --onlyvisible --pid {App.Id} --name ""^{Title}$""").Split(ControlChars.Lf).First
     End Function
 
     ''' <summary>
