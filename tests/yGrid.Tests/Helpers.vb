@@ -83,6 +83,8 @@ Public Module Helpers
         For Each Shown As Form In Application.OpenForms.Cast(Of Form).ToList
             Shown.Dispose()
         Next
+        ' Sends the windows' removal to the screen now, before a later test looks at it.
+        Application.DoEvents()
         OpenedMain = Nothing
     End Sub
 
@@ -170,13 +172,16 @@ Public Module Helpers
 End Module
 
 ''' <summary>
-''' yGrid.exe run under Mono as a user runs it, over stubs/sim, and driven with xdotool.
+''' yGrid.exe run under Mono as a user runs it, over stubs/sim, and driven with xdotool; ended on
+''' Dispose if it still runs.
 ''' </summary>
 Public Class UserSession
+    Implements IDisposable
 
     Public ReadOnly Home As String = Path.Combine(Path.GetTempPath, "ygrid-user-" & Guid.NewGuid.ToString("N"))
     Public App As Process
     Public MainWindow As String
+    Private Known As String() = {}
 
     Public ReadOnly Property IniFile As String
         Get
@@ -202,6 +207,7 @@ Public Class UserSession
         Dim Info As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "yGrid.exe") & """") With {.UseShellExecute = False}
         Info.EnvironmentVariables("XDG_CONFIG_HOME") = Home
         Info.EnvironmentVariables("IRSDK_STANDIN_DIR") = Path.Combine(RepoRoot, "stubs", "sim")
+        Known = XDo("search --name .").Split(ControlChars.Lf)
         App = Process.Start(Info)
         MainWindow = WaitForWindow("yGrid by Lorbeto Software")
         Threading.Thread.Sleep(1000)
@@ -209,8 +215,17 @@ Public Class UserSession
         XDo($"mousemove --window {MainWindow} {Size.Width * 49 \ 100} {Size.Height * 48 \ 100} click 1")
     End Sub
 
+    ''' <summary>
+    ''' The first shown window of this start with the title. Mono sets no _NET_WM_PID, so windows
+    ''' are told apart from those of other programs by leaving out the ones that stood before it.
+    ''' </summary>
     Public Function WaitForWindow(Title As String) As String
-        Return XDo($"search --sync --onlyvisible --pid {App.Id} --name ""^{Title}$""").Split(ControlChars.Lf).First
+        Dim Deadline As DateTime = Now.AddSeconds(20)
+        Do
+            Dim Found As String = XDo($"search --onlyvisible --name ""^{Title}$""").Split(ControlChars.Lf).Except(Known).FirstOrDefault(Function(Window) Window <> "")
+            If Found IsNot Nothing OrElse Now > Deadline Then Return Found
+            Threading.Thread.Sleep(200)
+        Loop
     End Function
 
     ''' <summary>
@@ -241,5 +256,9 @@ Public Class UserSession
         XDo($"mousemove --window {MainWindow} 30 40 click 1")
         Return App.WaitForExit(15000)
     End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If App IsNot Nothing AndAlso Not App.HasExited Then App.Kill()
+    End Sub
 
 End Class

@@ -283,35 +283,37 @@ Public Class UserJobTests
 
     <Fact>
     Public Sub QuitSavesPlacesAndSettingsAndEnds()
-        Dim User As New UserSession
-        User.StartYGrid()
-        User.WaitForWindow("Relative")
+        Using User As New UserSession
+            User.StartYGrid()
+            User.WaitForWindow("Relative")
 
-        Assert.True(User.Quit())
-        Dim Ini As String() = File.ReadAllLines(User.IniFile)
-        Assert.Contains(Ini, Function(Line) Line.StartsWith("MainWindowTop="))
-        Assert.Contains(Ini, Function(Line) Line.StartsWith("RelativeWindowTop="))
-        Assert.Contains(Ini, Function(Line) Line.StartsWith("PlayerWindowLeft="))
+            Assert.True(User.Quit())
+            Dim Ini As String() = File.ReadAllLines(User.IniFile)
+            Assert.Contains(Ini, Function(Line) Line.StartsWith("MainWindowTop="))
+            Assert.Contains(Ini, Function(Line) Line.StartsWith("RelativeWindowTop="))
+            Assert.Contains(Ini, Function(Line) Line.StartsWith("PlayerWindowLeft="))
+        End Using
     End Sub
 
     <Fact>
     Public Sub ADraggedOverlayComesBackWhereItWasLeft()
-        Dim User As New UserSession
-        User.StartYGrid("PlayerWindowLeft=300" & vbLf & "PlayerWindowTop=400")
-        Dim Player As String = User.WaitForWindow("Player")
-        Dim Before As Rectangle = User.SettledPlace(Player)
-        Assert.Equal(New Point(300, 400), Before.Location)
+        Using User As New UserSession
+            User.StartYGrid("PlayerWindowLeft=300" & vbLf & "PlayerWindowTop=400")
+            Dim Player As String = User.WaitForWindow("Player")
+            Dim Before As Rectangle = User.SettledPlace(Player)
+            Assert.Equal(New Point(300, 400), Before.Location)
 
-        UserSession.XDo($"windowraise {Player} mousemove --window {Player} 30 8 mousedown 1 sleep 0.3 mousemove_relative 40 40 sleep 0.3 mousemove_relative 60 80 sleep 0.5 mouseup 1")
-        Threading.Thread.Sleep(1000)
-        Dim Moved As Point = User.Place(Player).Location
-        Assert.Equal(New Point(Before.X + 100, Before.Y + 120), Moved)
-        Assert.True(User.Quit())
+            UserSession.XDo($"windowraise {Player} mousemove --window {Player} 30 8 mousedown 1 sleep 0.3 mousemove_relative 40 40 sleep 0.3 mousemove_relative 60 80 sleep 0.5 mouseup 1")
+            Threading.Thread.Sleep(1000)
+            Dim Moved As Point = User.Place(Player).Location
+            Assert.Equal(New Point(Before.X + 100, Before.Y + 120), Moved)
+            Assert.True(User.Quit())
 
-        User.StartYGrid()
-        Player = User.WaitForWindow("Player")
-        Assert.Equal(Moved, User.SettledPlace(Player).Location)
-        User.Quit()
+            User.StartYGrid()
+            Player = User.WaitForWindow("Player")
+            Assert.Equal(Moved, User.SettledPlace(Player).Location)
+            User.Quit()
+        End Using
     End Sub
 
 End Class
