@@ -43,8 +43,9 @@ Public Class clsDraw
 	End Sub
 
 	Public Sub SetFont(ByVal NewFont As Font)
+		' The shift lights keep the font their ShifterScale gives them.
 		For Each W As frmWindow In colWindows
-			W.SetListFont(NewFont)
+			If W IsNot fShiftLights Then W.SetListFont(NewFont)
 		Next
 	End Sub
 

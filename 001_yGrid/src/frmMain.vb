@@ -300,6 +300,8 @@ Public Class frmMain
         UseShiftLights = cSettings.sGet("UseShiftLights", True)
 
 
+        cDraw.SetFont(cUIFont.UIFont)
+
         ' Overlays are shown or hidden only while the wrapper runs.
         If Wrapper.IsRunning Then
             If UseShiftLights Then
@@ -307,7 +309,6 @@ Public Class frmMain
             Else
                 cDraw.HideShiftLights()
             End If
-            cDraw.SetFont(cUIFont.UIFont)
 
             If UseRelativeForm Then
                 cDraw.ShowRelative()

@@ -46,7 +46,7 @@ Partial Class frmSpeedLimit
         '
         'lblSpeed
         '
-        Me.lblSpeed.Font = New System.Drawing.Font("Microsoft Sans Serif", 28.0!, System.Drawing.FontStyle.Bold)
+        Me.lblSpeed.Font = New System.Drawing.Font("Microsoft Sans Serif", 20.0!, System.Drawing.FontStyle.Bold)
         Me.lblSpeed.ForeColor = System.Drawing.Color.LightGreen
         Me.lblSpeed.Location = New System.Drawing.Point(4, 78)
         Me.lblSpeed.Name = "lblSpeed"

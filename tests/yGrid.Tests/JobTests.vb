@@ -176,6 +176,8 @@ Public Class JobTests
         Assert.EndsWith("m", Warning.lblDistance.Text)
         Assert.InRange(Val(Warning.lblTheirSpeed.Text), 1, 44)
         Assert.EndsWith(" km/h", Warning.lblTheirSpeed.Text)
+        ' Over a whole loop of the race, hidden and shown again, it keeps its designed size.
+        Assert.False(Pump(Function() Warning.Size <> New Size(175, 218) OrElse Warning.lblTheirSpeed.Height <> 33, 7))
     End Sub
 
     <Fact>
@@ -212,6 +214,8 @@ Public Class JobTests
         Assert.Contains("AppFontSize=12", Ini)
         Assert.False(UseRelativeForm)
         Assert.Equal(12, cUIFont.UIFont.Size)
+        Assert.Equal(12, Part(Of Font)(Overlay(Of clsDrawRelative)(Main).List1).Size)
+        Assert.Equal(24, Part(Of Font)(Overlay(Of clsDrawShiftLights)(Main).List1).Size)
     End Sub
 
     <Fact>
