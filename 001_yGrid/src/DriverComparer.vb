@@ -64,13 +64,14 @@ Public Module DriverComparer
                 fX = iX.DistanceFromPlayerMorY
                 fY = iY.DistanceFromPlayerMorY
 
-                'If either is -1, equal!
+                ' A car at -1 sorts after every other car, so the order stays consistent.
+                If fX = -1 And fY = -1 Then Return 0
                 If fX = -1 Then
-                    Return 0
+                    Return 1
                 End If
 
                 If fY = -1 Then
-                    Return 0
+                    Return -1
                 End If
 
                 ' Descending, so the farthest car sorts first: with 12.5 and 40, 40 comes first.

@@ -528,6 +528,7 @@ Public Class clsDraw
 			Row.FG = Color.LightGray
 			fYAML.AddRow(Row)
 		Next
+		fYAML.DrawGrid()
 	End Sub
 
 	Sub UpdateAll()
@@ -553,6 +554,8 @@ Public Class clsDraw
 					HideAlerts()
 					HideTiming()
 					HideShiftLights()
+					fSpeed.Hide()
+					fWarning.SaveAndHide()
 				Else
 					'sets the speed limit
 					If UsePitSpeedForm Then UpdateSpeedLimit()
@@ -608,6 +611,7 @@ Public Class clsDraw
 				End If
 
 			Catch ex As Exception
+				cLog.AddAction(ex, Reflection.MethodBase.GetCurrentMethod)
 			End Try
 
 			' Reset after the Try, so the guard is released even when an update throws.

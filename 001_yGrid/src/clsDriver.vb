@@ -438,9 +438,8 @@ Public Class clsDriver
 
         For i = 0 To myData.Length - 1
 
-            ' Splitting on every colon keeps only the text between the first and second colon,
-            ' so a value that itself contains a colon is cut short.
-            Dim key As String() = Split(myData(i), ":")
+            ' Only the first colon splits, so a value that itself contains a colon is kept whole.
+            Dim key As String() = Split(myData(i), ":", 2)
 
             If key.Length > 1 Then
                 ' Trim also removes a trailing carriage return, so CRLF input still matches

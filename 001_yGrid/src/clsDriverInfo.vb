@@ -62,9 +62,9 @@ Public Class clsDriverInfo
                     CurDriver.PercentTrackCoveredThisTick = 0
 
                 ElseIf CurDriver.PrevTrackPercent > CurDriver.TrackPercent Then
-                    ' The car crossed the line since the last tick. Example: from 95 to 3 gives
-                    ' 100 - (95 - 3) = 8.
-                    CurDriver.PercentTrackCoveredThisTick = 100 - (CurDriver.PrevTrackPercent - CurDriver.TrackPercent)
+                    ' The car crossed the line since the last tick. Example: from 0.95 to 0.03 gives
+                    ' 1 - (0.95 - 0.03) = 0.08 of a lap.
+                    CurDriver.PercentTrackCoveredThisTick = 1 - (CurDriver.PrevTrackPercent - CurDriver.TrackPercent)
 
                 Else
                     CurDriver.PercentTrackCoveredThisTick = CurDriver.TrackPercent - CurDriver.PrevTrackPercent
@@ -274,10 +274,11 @@ Public Class clsDriverInfo
                 Else
                     NewDriver = New clsDriver
                     Call colDrivers.Add(NewDriver, DriverID.ToString)
-                    Call colUserIDLookup.Add(NewDriver.UserID, DriverID.ToString)
                 End If
                 ' The split removed the "CarIdx:" label, so it is restored before parsing.
                 Call NewDriver.ReadFromYaml("CarIdx:" & strDriver)
+                ' The user id is known only once the driver is parsed; it leads to the car index.
+                If Not colUserIDLookup.Contains(NewDriver.UserID.ToString) Then Call colUserIDLookup.Add(DriverID, NewDriver.UserID.ToString)
             End If
         Next
         Return True

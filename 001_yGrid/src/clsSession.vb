@@ -65,15 +65,14 @@ Public Class clsSession
         Dim arrValueHeader() As String
 
         ' Results blocks are cut out first, so the line loop below only sees the session's own
-        ' fields.
-        Dim strYaml As String = cXML.ExtractBetweenTags(YAML, "SessionNum:", "ResultsAverageLapTime:")
+        ' fields. The block runs to the first blank line or its end.
+        Dim strYaml As String = cXML.ExtractBetweenTags(YAML, "SessionNum:", vbLf & vbLf)
 
         ' A failure in either results block is ignored, and the remaining fields are still parsed.
         Try
             Dim arrPositions As String = cXML.ExtractBetweenTags(strYaml, "ResultsPositions:", "ResultsFastestLap:")
-            ' This runs before the SessionType line is read, so ExtractPositions sees Type from an
-            ' earlier read of this object or its default. QualiPosition is set only when an
-            ' existing qualifying session is parsed again.
+            ' This runs before the SessionType line is read, so the qualifying places are set
+            ' after the line loop, once Type is known.
             ExtractPositions(arrPositions)
             strYaml = Replace(strYaml, arrPositions, "")
         Catch ex As Exception
@@ -81,7 +80,8 @@ Public Class clsSession
         End Try
 
         Try
-            Dim arrFastestLap As String = cXML.ExtractBetweenTags(strYaml, "ResultsFastestLap:", "ResultsAverageLapTime:")
+            ' The block runs on through the results summary, which ExtractFastestLap also reads.
+            Dim arrFastestLap As String = cXML.ExtractBetweenTags(strYaml, "ResultsFastestLap:", vbLf & vbLf)
             ExtractFastestLap(arrFastestLap)
             strYaml = Replace(strYaml, arrFastestLap, "")
         Catch ex As Exception
@@ -127,6 +127,8 @@ Public Class clsSession
                         End If
                     Case "SessionTrackRubberState"
                         SessionTrackRubberState = arrValueHeader(1)
+                    Case "SessionName"
+                        SessionName = arrValueHeader(1)
                     Case "SessionSubType"
                         SessionSubType = arrValueHeader(1)
                     Case "SessionSkipped"
@@ -148,6 +150,12 @@ Public Class clsSession
                 End Select
             End If
         Next
+
+        If Type = SessionType.Qualy Then
+            For Each Position As clsPosition In colStartingPositions
+                Position.QualiPosition = Position.Position
+            Next
+        End If
         Return True
     End Function
 

@@ -174,6 +174,8 @@ Public Class frmMain
         cSettingsW.StoreWindowSettings("Main", Me)
         cSettings.SaveSettings(Settings_File)
         Wrapper.Stop()
+        ' A downloaded update is started as yGrid ends.
+        If RunOnExit <> "" Then cFile.RunFile(RunOnExit)
         End
     End Sub
 

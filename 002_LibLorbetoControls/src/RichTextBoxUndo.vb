@@ -12,7 +12,7 @@ Public Class RichTextBoxUndo
     ''' </summary>
     <StructLayout(LayoutKind.Sequential)>
     Private Class EDITSTREAM
-        Public dwCookie As MemoryStream   ' user value passed back to callback function
+        Public dwCookie As IntPtr         ' user value passed back to callback function
         Public dwError As Integer         ' error code from last operation
         Public pfnCallback As EditStreamCallback ' pointer to callback function
     End Class
@@ -21,7 +21,7 @@ Public Class RichTextBoxUndo
     ''' Must match the native EditStreamCallback signature, because the control calls it through
     ''' pfnCallback.
     ''' </summary>
-    Private Delegate Function EditStreamCallback(ByVal dwCookie As MemoryStream, ByVal pbBuff As Integer, ByVal cb As Integer, ByRef pcb As Integer) As Integer
+    Private Delegate Function EditStreamCallback(ByVal dwCookie As IntPtr, ByVal pbBuff As IntPtr, ByVal cb As Integer, ByRef pcb As Integer) As Integer
 
     ' Notification messages sent to the RichTextBox control
     Private Enum WindowMessages
@@ -65,9 +65,13 @@ Public Class RichTextBoxUndo
         Using ms As New MemoryStream
             Dim ed As New EDITSTREAM()
             ed.pfnCallback = AddressOf EditStreamProc
-            ed.dwCookie = ms
+            ' The stream reaches the callback through a handle, as a managed object cannot be
+            ' passed as the native cookie.
+            Dim Cookie As GCHandle = GCHandle.Alloc(ms)
+            ed.dwCookie = GCHandle.ToIntPtr(Cookie)
             ' Without SFF_SELECTION this streams the whole content, not just the selection.
             SendMessage(Handle, EM_STREAMOUT, SF_RTF Or SF_USECODEPAGE Or CP_UTF8_HIGH, ed)
+            Cookie.Free()
             ' The stream sits at its end after writing, so without rewinding ReadToEnd returns
             ' nothing.
             ms.Seek(0, SeekOrigin.Begin)
@@ -82,11 +86,11 @@ Public Class RichTextBoxUndo
     ''' Called repeatedly with cb bytes at pbBuff. Setting pcb to cb reports all bytes taken, and
     ''' returning 0 lets streaming continue.
     ''' </summary>
-    Private Function EditStreamProc(ByVal dwCookie As MemoryStream, ByVal pbBuff As Integer, ByVal cb As Integer, ByRef pcb As Integer) As Integer
+    Private Function EditStreamProc(ByVal dwCookie As IntPtr, ByVal pbBuff As IntPtr, ByVal cb As Integer, ByRef pcb As Integer) As Integer
         pcb = cb
         Dim storage As Byte() = New Byte(cb - 1) {}
         Marshal.Copy(pbBuff, storage, 0, cb)
-        dwCookie.Write(storage, 0, cb)
+        CType(GCHandle.FromIntPtr(dwCookie).Target, MemoryStream).Write(storage, 0, cb)
         Return 0
     End Function
 
@@ -251,6 +255,8 @@ Public Class RichTextBoxUndo
         Try
 
             SelectionStart = RestorableItem.Position
+            ' Any selection is dropped, so restored text is inserted and overwrites nothing.
+            SelectionLength = 0
 
             Select Case RestorableItem.EditType
                 Case EditType.Inserted
@@ -325,6 +331,7 @@ Public Class RichTextBoxUndo
                             Keys.F1 To Keys.F12,
                             Keys.Escape,
                             Keys.ControlKey,
+                            Keys.ShiftKey,
                             Keys.Alt
 
                             ' With Shift held, navigation keys leave the typing item open.
@@ -338,19 +345,32 @@ Public Class RichTextBoxUndo
                         Case Keys.Enter, Keys.Return
                             'Don't set UpdateLastoperation(), or ENTER key will
                             '  not register
+                            ' A selection that the key replaces is recorded as Deleted first.
+                            If SelectionLength > 0 Then AddRestorableItem(EditType.Deleted, SelectionStart, SelectedText)
                             AddRestorableItem(EditType.Inserted, SelectionStart, vbCrLf)
                             IsTyping = True
 
                         Case Keys.Space
+                            If SelectionLength > 0 Then AddRestorableItem(EditType.Deleted, SelectionStart, SelectedText)
                             AddRestorableItem(EditType.Inserted, SelectionStart, Space(1))
                             IsTyping = True
 
                         Case Keys.Back
                             ' With no selection, the character before the caret is recorded, or
-                            ' nothing at the start of the text. A selection is recorded as one
-                            ' Deleted item.
+                            ' nothing at the start of the text; with Ctrl, the word before the
+                            ' caret and the spaces after it, as one Deleted item. A selection is
+                            ' recorded as one Deleted item.
                             If SelectionLength = 0 Then
-                                If SelectionStart > 0 Then
+                                If SelectionStart > 0 And MyComputer.Keyboard.CtrlKeyDown Then
+                                    Dim WordStart As Integer = SelectionStart
+                                    Do While WordStart > 0 AndAlso Char.IsWhiteSpace(Text(WordStart - 1))
+                                        WordStart -= 1
+                                    Loop
+                                    Do While WordStart > 0 AndAlso Not Char.IsWhiteSpace(Text(WordStart - 1))
+                                        WordStart -= 1
+                                    Loop
+                                    AddRestorableItem(EditType.Deleted, WordStart, Text.Substring(WordStart, SelectionStart - WordStart))
+                                ElseIf SelectionStart > 0 Then
                                     AddRestorableItem(EditType.Backspace, SelectionStart - 1, Me.Text.Substring(SelectionStart - 1, 1))
                                 End If
                             Else

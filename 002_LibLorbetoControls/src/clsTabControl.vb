@@ -12,7 +12,9 @@ Public Class clsTabControl
     Private Sub DrawItem(sender As Object, e As System.Windows.Forms.DrawItemEventArgs) Handles MyBase.DrawItem
         Dim tPage As TabPage = TabPages(e.Index)
 
-        e.Graphics.FillRectangle(New SolidBrush(tPage.BackColor), e.Bounds)
+        Using PageBrush As New SolidBrush(tPage.BackColor)
+            e.Graphics.FillRectangle(PageBrush, e.Bounds)
+        End Using
 
         Dim paddedBounds As Rectangle = e.Bounds
         ' Selected tab text sits 2 pixels higher and other tabs 1 pixel lower. All tab text shifts

@@ -88,6 +88,7 @@ Public Class ucColour
             SetScrollBars()
             DisplaySample()
         End If
+        cdl.Dispose()
 
     End Sub
     Private Sub SetScrollBars()
@@ -143,6 +144,7 @@ Public Class ucColour
             ' The second sample swaps the roles and shows the current colour against the sample
             ' foreground.
             ClsDraw.DrawSample(picSample2, xFont, mvarCurrentColour, mvarSampleFG, "Reversed Text")
+            xFont.Dispose()
         Catch ex As Exception
             colErrors.Add(ex.Message & " in " & System.Reflection.MethodBase.GetCurrentMethod().Name)
         End Try
@@ -211,23 +213,23 @@ Public Class ucColour
 
     ''' <summary>
     ''' These ranges replace the designer's 0 to 32767 so each bar maps one to one onto a colour
-    ''' channel.
+    ''' channel. A user can move a bar up to Maximum - LargeChange + 1, so 264 reaches 255.
     ''' </summary>
     Private Sub ucColour_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         HSRed.Minimum = 0
-        HSRed.Maximum = 255
+        HSRed.Maximum = 264
         HSRed.SmallChange = 1
         HSRed.LargeChange = 10
         HSGreen.Minimum = 0
-        HSGreen.Maximum = 255
+        HSGreen.Maximum = 264
         HSGreen.SmallChange = 1
         HSGreen.LargeChange = 10
         HSBlue.Minimum = 0
-        HSBlue.Maximum = 255
+        HSBlue.Maximum = 264
         HSBlue.SmallChange = 1
         HSBlue.LargeChange = 10
         HSAlpha.Minimum = 0
-        HSAlpha.Maximum = 255
+        HSAlpha.Maximum = 264
         HSAlpha.SmallChange = 1
         HSAlpha.LargeChange = 10
     End Sub

@@ -45,6 +45,16 @@ Public Module Helpers
     End Function
 
     ''' <summary>
+    ''' A folder holding a fake xdg-open that writes the path it is given to "opened" beside it.
+    ''' </summary>
+    Public Function FakeOpenerFolder() As String
+        Dim FakeOpener As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N"))).FullName
+        File.WriteAllText(Path.Combine(FakeOpener, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" > """ & FakeOpener & "/opened""" & vbLf)
+        Process.Start("chmod", "+x """ & Path.Combine(FakeOpener, "xdg-open") & """").WaitForExit()
+        Return FakeOpener
+    End Function
+
+    ''' <summary>
     ''' A copy of stubs/sim that a test may change.
     ''' </summary>
     Public Function CopyOfSim() As String

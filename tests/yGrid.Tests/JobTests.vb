@@ -72,6 +72,35 @@ Public Class JobTests
         Assert.Equal({"#3", "3.4k", "A4", "Running"}, {Ben(1), Ben(6), Ben(7), Ben(8)})
         Assert.StartsWith("1:18.100 (-0.", Ben(9))
         Assert.EndsWith("m", Ben(4))
+
+        ' A car at -1 goes last and leaves the others in order.
+        Dim Cars As clsDriver() = {10, -1, 50}.Select(Function(D) New clsDriver With {.DistanceFromPlayerMorY = D}).ToArray
+        Array.Sort(Cars, New DriverComparer.clsDistFromPlayerComparer)
+        Assert.Equal({50.0F, 10.0F, -1.0F}, Cars.Select(Function(D) D.DistanceFromPlayerMorY))
+    End Sub
+
+    <Fact>
+    Public Sub SessionTextGivesResultsQualifyingPlacesAndDriversByUserId()
+        Dim Info As New clsSessionInfo
+        Info.ReadFromYaml("SessionInfo:
+ Sessions:
+ - SessionNum: 0
+   SessionType: Lone Qualify
+   ResultsPositions:
+   - Position: 1
+     CarIdx: 4
+   ResultsFastestLap:
+   - CarIdx: 4
+     FastestTime: 80.1000
+   ResultsAverageLapTime: 81.2000
+   ResultsOfficial: 1
+")
+        Assert.Equal(1, Info.QualySession.QualiPositionByCarIDX(4))
+        Assert.Equal({"80.1000", "81.2000", "1"}, {Info.QualySession.FastestLaptime, Info.QualySession.ResultsAverageLapTime, Info.QualySession.ResultsOfficial})
+
+        Dim Drivers As New clsDriverInfo
+        Drivers.ReadFromYaml(File.ReadAllText(Path.Combine(RepoRoot, "stubs", "sim", "session.yaml")))
+        Assert.Equal("Ben Fast", Drivers.DriverByUserID(1002).UserName)
     End Sub
 
     <Fact>
@@ -182,7 +211,10 @@ Public Class JobTests
 
     <Fact>
     Public Sub PitSpeedWarningShowsTheLimitAndThePlayersSpeed()
-        Dim Main As frmMain = StartMain()
+        ' After the pit lane the player leaves the car for a while.
+        Dim Sim As String = CopyOfSim()
+        File.AppendAllText(Path.Combine(Sim, "telemetry.txt"), String.Concat(Enumerable.Repeat(vbLf & "---" & vbLf & "CarIdxTrackSurface=NotInWorld,NotInWorld,OnTrack,OnTrack,OnTrack,OnTrack,OnTrack", 20)))
+        Dim Main As frmMain = StartMain(Sim)
         Dim Speed As frmSpeedLimit = Part(Of frmSpeedLimit)(Overlay(Of clsDrawPitSpeed)(Main))
         Assert.True(Pump(Function() Speed.Visible AndAlso Val(Speed.lblSpeed.Text) > 60))
 
@@ -190,6 +222,9 @@ Public Class JobTests
         Assert.Equal(Color.Red, Speed.lblSpeed.BackColor)
         Assert.True(Pump(Function() Speed.Visible AndAlso Val(Speed.lblSpeed.Text) <= 60))
         Assert.Equal(Color.Black, Speed.lblSpeed.BackColor)
+
+        Assert.True(Pump(Function() Not Overlay(Of clsDrawRelative)(Main).Visible))
+        Assert.False(Speed.Visible Or Overlay(Of frmWarning)(Main).Visible)
     End Sub
 
     <Fact>
@@ -220,9 +255,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub ViewLogFileOpensTheWrittenLog()
-        Dim FakeOpener As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N"))).FullName
-        File.WriteAllText(Path.Combine(FakeOpener, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" > """ & FakeOpener & "/opened""" & vbLf)
-        Process.Start("chmod", "+x """ & Path.Combine(FakeOpener, "xdg-open") & """").WaitForExit()
+        Dim FakeOpener As String = FakeOpenerFolder()
         Dim OldPath As String = Environment.GetEnvironmentVariable("PATH")
         Environment.SetEnvironmentVariable("PATH", FakeOpener & ":" & OldPath)
         Try
@@ -287,11 +320,23 @@ Public Class UserJobTests
 
     <Fact>
     Public Sub QuitSavesPlacesAndSettingsAndEnds()
-        Using User As New UserSession
-            User.StartYGrid()
+        Dim FakeOpener As String = FakeOpenerFolder()
+        Dim OldPath As String = Environment.GetEnvironmentVariable("PATH")
+        Using User As New UserSession, Site As New StaticServer(Path.Combine(RepoRoot, "stubs", "update-server"))
+            Environment.SetEnvironmentVariable("PATH", FakeOpener & ":" & OldPath)
+            User.StartYGrid("UpdateSite=" & Site.Address)
+            Environment.SetEnvironmentVariable("PATH", OldPath)
             User.WaitForWindow("Relative")
+            ' Tools > Check for Update, then Download (with the window moved clear of the overlays).
+            UserSession.XDo($"mousemove --window {User.MainWindow} 102 12 click 1 sleep 0.7 mousemove --window {User.MainWindow} 120 40 click 1")
+            Dim Updater As String = User.WaitForWindow("yGrid 1.1.0")
+            UserSession.XDo($"windowmove {Updater} 800 600 sleep 0.5 mousemove --window {Updater} 358 236 click 1")
+            Dim UpdaterFile As String = Path.Combine(User.Home, "yGrid", "yGridUpd.exe")
+            Assert.True(Pump(Function() File.Exists(UpdaterFile)))
 
             Assert.True(User.Quit())
+            ' The downloaded updater is started as yGrid ends.
+            Assert.Equal(UpdaterFile, File.ReadAllText(Path.Combine(FakeOpener, "opened")).Trim)
             Dim Ini As String() = File.ReadAllLines(User.IniFile)
             Assert.Contains(Ini, Function(Line) Line.StartsWith("MainWindowTop="))
             Assert.Contains(Ini, Function(Line) Line.StartsWith("RelativeWindowTop="))

@@ -61,6 +61,7 @@ Public Class CustomScrollbar
     ''' </summary>
     Public Sub SetBarBG(NewBG As Color)
         moChannelColor = NewBG
+        ThumbBrush.Dispose()
         ThumbBrush = New SolidBrush(Color.FromArgb(120, moChannelColor))
         Invalidate()
     End Sub
@@ -244,7 +245,9 @@ Public Class CustomScrollbar
     Protected Overrides Sub OnPaint(e As PaintEventArgs)
         e.Graphics.InterpolationMode = InterpolationMode.NearestNeighbor
         e.Graphics.DrawImage(UpArrowImage, New Rectangle(0, 0, Me.Width, UpArrowImage.Height))
-        e.Graphics.FillRectangle(New SolidBrush(moChannelColor), New Rectangle(0, UpArrowImage.Height, Me.Width, Me.Height - DownArrowImage.Height))
+        Using ChannelBrush As New SolidBrush(moChannelColor)
+            e.Graphics.FillRectangle(ChannelBrush, New Rectangle(0, UpArrowImage.Height, Me.Width, Me.Height - DownArrowImage.Height))
+        End Using
 
         ' The thumb: caps at both ends, the middle piece, and the two spans sharing what is left.
         Dim spanLength As Integer = (CalcThumbHeight() - (ThumbMiddleImage.Height + ThumbTopImage.Height + ThumbBottomImage.Height)) / 2
@@ -259,7 +262,7 @@ Public Class CustomScrollbar
         Next
 
         e.Graphics.DrawImage(DownArrowImage, New Rectangle(0, Me.Height - DownArrowImage.Height, Me.Width, DownArrowImage.Height))
-        e.Graphics.FillRectangle(ThumbBrush, New RectangleF(0, 0, e.ClipRectangle.Width, e.ClipRectangle.Height))
+        e.Graphics.FillRectangle(ThumbBrush, e.ClipRectangle)
     End Sub
 
     ''' <summary>

@@ -387,7 +387,9 @@ Public Class CustomScrollbarH
 
         ' The tint is painted last over the whole clip area, so it also covers the arrows and
         ' thumb. ThumbBrush stays fully transparent until SetBarBG sets a tint.
-        e.Graphics.FillRectangle(ThumbBrush, New RectangleF(0, 0, e.ClipRectangle.Width, e.ClipRectangle.Height))
+        e.Graphics.FillRectangle(ThumbBrush, e.ClipRectangle)
+        hBrush.Dispose()
+        topLineBrush.Dispose()
     End Sub
 
     Public Overrides Property AutoSize As Boolean
@@ -424,9 +426,9 @@ Public Class CustomScrollbarH
         rchunk = New Rectangle(cTotal, 1, porttionLength, Me.Height - 2)
         e.Graphics.DrawImage(ThumbRightSpanImage, rchunk)
 
-        cTotal += porttionLength / 2
+        cTotal += porttionLength
 
-        e.Graphics.DrawImage(ThumbRightImage, New Rectangle(cTotal, 1, porttionLength, Me.Height - 2))
+        e.Graphics.DrawImage(ThumbRightImage, New Rectangle(cTotal, 1, ThumbRightImage.Width, Me.Height - 2))
     End Sub
 
     ''' <summary>
@@ -621,6 +623,7 @@ Public Class CustomScrollbarH
     ''' </summary>
     Private Sub SetupBrushTint()
         Dim newColor As Color = Color.FromArgb(120, moChannelColor)
+        ThumbBrush.Dispose()
         ThumbBrush = New SolidBrush(newColor)
     End Sub
 

@@ -347,8 +347,9 @@ Namespace CustomControls
         Public Sub MakeOpaque(BGColor As Color)
 
 
-            BackColor = BGColor
+            ' The flag is cleared first, so the brushes and scrollbars are rebuilt from BGColor.
             Transparent = False
+            BackColor = BGColor
 
 
         End Sub
@@ -433,6 +434,7 @@ Namespace CustomControls
             Dim C As clsCell
 
             Header.Cells.Clear()
+            ColWidths.Clear()
 
             For Each Head As String In HeaderRow
 
@@ -588,6 +590,7 @@ Namespace CustomControls
                 End If
 
                 UpdateScrollbarMax()
+                RenumberRows()
 
                 Return True
 
@@ -680,6 +683,8 @@ Namespace CustomControls
                     If GridRows(i).Equals(R) Then
 
                         GridRows.Remove(i)
+                        UpdateScrollbarMax()
+                        RenumberRows()
                         Exit For
 
                     End If
@@ -1599,6 +1604,8 @@ Namespace CustomControls
 
         Private Sub CreateBackground()
 
+            Dim OldBackground As Image = PicDisplay.BackgroundImage
+
             Try
 
                 PicDisplay.BackgroundImage = New Bitmap(ClientSize.Width, ClientSize.Height)
@@ -1608,6 +1615,9 @@ Namespace CustomControls
                 PicDisplay.BackgroundImage = New Bitmap(50, 50)
 
             End Try
+
+            ' The replaced bitmap is released now rather than left to the finaliser.
+            If OldBackground IsNot Nothing Then OldBackground.Dispose()
 
         End Sub
 
@@ -1663,8 +1673,6 @@ Namespace CustomControls
 
                 Array.Sort(MyArray, R)
 
-                RenumberRows()
-
             Catch ex As Exception
 
             End Try
@@ -1686,6 +1694,9 @@ Namespace CustomControls
                 End If
 
             Next
+
+            ' Numbered in the new order, so the focused row's index below is its new place.
+            RenumberRows()
 
             'Find the focused item
 
@@ -2165,7 +2176,7 @@ Namespace CustomControls
 
                 CustomScrollbar1.Value = RowIndex
 
-            ElseIf RowIndex > TopRowIndex + VisibleRows Then
+            ElseIf RowIndex >= TopRowIndex + VisibleRows Then
 
                 If VisibleRows >= GridRows.Count Then
 
