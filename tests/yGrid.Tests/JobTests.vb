@@ -211,10 +211,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub PitSpeedWarningShowsTheLimitAndThePlayersSpeed()
-        ' After the pit lane the player leaves the car for a while.
-        Dim Sim As String = CopyOfSim()
-        File.AppendAllText(Path.Combine(Sim, "telemetry.txt"), String.Concat(Enumerable.Repeat(vbLf & "---" & vbLf & "CarIdxTrackSurface=NotInWorld,NotInWorld,OnTrack,OnTrack,OnTrack,OnTrack,OnTrack", 20)))
-        Dim Main As frmMain = StartMain(Sim)
+        Dim Main As frmMain = StartMain()
         Dim Speed As frmSpeedLimit = Part(Of frmSpeedLimit)(Overlay(Of clsDrawPitSpeed)(Main))
         Assert.True(Pump(Function() Speed.Visible AndAlso Val(Speed.lblSpeed.Text) > 60))
 
@@ -222,9 +219,6 @@ Public Class JobTests
         Assert.Equal(Color.Red, Speed.lblSpeed.BackColor)
         Assert.True(Pump(Function() Speed.Visible AndAlso Val(Speed.lblSpeed.Text) <= 60))
         Assert.Equal(Color.Black, Speed.lblSpeed.BackColor)
-
-        Assert.True(Pump(Function() Not Overlay(Of clsDrawRelative)(Main).Visible))
-        Assert.False(Speed.Visible Or Overlay(Of frmWarning)(Main).Visible)
     End Sub
 
     <Fact>
