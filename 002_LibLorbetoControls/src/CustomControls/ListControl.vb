@@ -682,9 +682,7 @@ Namespace CustomControls
 
                     If GridRows(i).Equals(R) Then
 
-                        GridRows.Remove(i)
-                        UpdateScrollbarMax()
-                        RenumberRows()
+                        DeleteRow(i)
                         Exit For
 
                     End If
