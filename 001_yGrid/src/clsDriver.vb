@@ -23,7 +23,7 @@ Public Class clsDriver
     ''' Starts five seconds in the past, so a new driver reports IsOrWasOfftrack as False as
     ''' soon as any time has passed.
     ''' </summary>
-    Public LastOfftrack As DateTime = Now.Subtract(New TimeSpan(0, 0, 5))
+    Public LastOfftrack As DateTime = Now.Subtract(New TimeSpan(0, 0, OfftrackSecondsHeld))
     Private mvarTrackSurface As iRacingSdkWrapper.TrackSurfaces
     Private mvarTrackPercent As Single
     Private mvarPrevTrackPercent As Single
@@ -93,7 +93,7 @@ Public Class clsDriver
     Public Function IsOrWasOfftrack() As Boolean
         ' True while off track and for five seconds after the last tick that reported
         ' OffTrack, because the setter refreshes LastOfftrack on every such tick.
-        If TrackSurface = iRacingSdkWrapper.TrackSurfaces.OffTrack Or (Now.Subtract(LastOfftrack).TotalSeconds <= 5) Then Return True
+        If TrackSurface = iRacingSdkWrapper.TrackSurfaces.OffTrack Or (Now.Subtract(LastOfftrack).TotalSeconds <= OfftrackSecondsHeld) Then Return True
         Return False
     End Function
 
@@ -446,7 +446,7 @@ Public Class clsDriver
                 ' the keys.
                 key(0) = key(0).Trim
                 ' All double quotes are stripped from the value, including any inside it.
-                key(1) = Replace(key(1).Trim, """", "")
+                key(1) = Replace(key(1).Trim, DblQuote, "")
 
                 ' Unknown keys are ignored. Fields whose keys are absent keep their earlier
                 ' values, so calling this again only overwrites what the text contains.

@@ -283,7 +283,7 @@ Public Class frmMain
     End Sub
 
     Private Sub ReadSettings()
-        cUIFont.UIFont = New System.Drawing.Font(Me.Font.Name, cSettings.sGet("AppFontSize", 9))
+        cUIFont.UIFont = New System.Drawing.Font(Me.Font.Name, cSettings.sGet("AppFontSize", DefaultFontSize))
         ' The current value is the default. It also sets the step size of GapCounter.
         UpdatesPerSecond = cSettings.sGet("UpdatesPerSec", UpdatesPerSecond)
         Wrapper.TelemetryUpdateFrequency = UpdatesPerSecond
