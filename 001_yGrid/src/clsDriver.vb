@@ -297,33 +297,32 @@ Public Class clsDriver
         ' Entering/Exiting reports the rel position wrong indeed. However, its close enough for this function. As a typical position will be a correct-ish
 
 
-        Dim RacePosCarA As clsDriver
+        Dim CarA As clsDriver
         Dim TrackLength As Single
-        Dim DegsPerLap As Single
+        Dim TrackLengthPerDeg As Single
 
         If OtherCarIDX = CarIDX Then Return 0 'Same Car
 
         If TrackPercent < 0 Then Return 0 'Not Driving
 
-        RacePosCarA = cDriverInfo.DriverByCarIDX(OtherCarIDX)
+        CarA = cDriverInfo.DriverByCarIDX(OtherCarIDX)
 
         TrackLength = cWeekendInfo.TrackLengthMY()
-        ' This is track length per degree, not degrees per lap. Dividing a position by it maps
-        ' the lap onto 0 to 360.
-        DegsPerLap = TrackLength / 360
+        ' Dividing a position by it maps the lap onto 0 to 360.
+        TrackLengthPerDeg = TrackLength / 360
 
         ' Floating division by zero does not throw in .NET, so this check still runs before
         ' the value is used.
         If TrackLength <= 0 Then Return 0 'Can't calc
 
-        If RacePosCarA.TrackPercent < 0 Then Return 0
+        If CarA.TrackPercent < 0 Then Return 0
 
         Try
 
             Dim RacePosFromPlayerCarA As Single
             Dim RacePosFromPlayerCarB As Single
 
-            RacePosFromPlayerCarA = cConv.TrackPercentToMY(RacePosCarA.TrackPercent)
+            RacePosFromPlayerCarA = cConv.TrackPercentToMY(CarA.TrackPercent)
             RacePosFromPlayerCarB = cConv.TrackPercentToMY(Me.TrackPercent)
 
             ' ok so an example. Player is on the finish line, (0) and the other car is on the line for its first turn. All is well here.
@@ -335,8 +334,8 @@ Public Class clsDriver
             Dim RacePosCarBInDegs As Single
             ' Example: on a 4000 track one degree is about 11.11. The other car at 3800 is
             ' about 342 degrees, and this car at 200 is about 18.
-            RacePosCarAInDegs = RacePosFromPlayerCarA / DegsPerLap
-            RacePosCarBInDegs = RacePosFromPlayerCarB / DegsPerLap
+            RacePosCarAInDegs = RacePosFromPlayerCarA / TrackLengthPerDeg
+            RacePosCarBInDegs = RacePosFromPlayerCarB / TrackLengthPerDeg
 
             Dim HalfLapInDegs As Single
             HalfLapInDegs = 180
@@ -387,7 +386,7 @@ Public Class clsDriver
             End Select
 
             ' Converts degrees back to track units. Example: 36 degrees times 11.11 gives 400.
-            Return (LapDistApart * DegsPerLap)
+            Return (LapDistApart * TrackLengthPerDeg)
         Catch ex As Exception
             cLog.AddAction(ex, Reflection.MethodBase.GetCurrentMethod())
             Return 0
