@@ -19,8 +19,6 @@ Public Class clsDrawRelative
     Public Sub UpdateList()
         Try
 
-            Dim Telem As iRacingSdkWrapper.Telemetry = cGlobals.Telem
-            Dim playerRow As New clsRow
             Dim list As New List(Of clsDriver)
 
             For Each driver As clsDriver In cDriverInfo
@@ -48,9 +46,7 @@ Public Class clsDrawRelative
 
             Dim predicate As New Predicate(Of clsDriver)(AddressOf DriverComparer.FindPlayerInArray)
             Dim playerIndex As Integer = Array.FindIndex(list1, predicate)
-            Dim pRow As New clsRow
-
-            pRow = CreateRelativeRow(list1(playerIndex))
+            Dim pRow As clsRow = CreateRelativeRow(list1(playerIndex))
 
             Dim CarsAhead As New clsCollection(Of clsRow), CarsBehind As New clsCollection(Of clsRow)
 
@@ -61,7 +57,6 @@ Public Class clsDrawRelative
             ' Takes at most three cars on each side, fewer when the player is near either end of
             ' the array.
             For n = playerIndex - 1 To 0 Step -1
-                Row = New clsRow
                 Row = CreateRelativeRow(list1(n))
                 CarsAhead.Add(Row)
 
@@ -70,7 +65,6 @@ Public Class clsDrawRelative
             Next
             i2 = 0
             For n = playerIndex + 1 To list1.Length - 1
-                Row = New clsRow
                 Row = CreateRelativeRow(list1(n))
                 CarsBehind.Add(Row)
                 i2 = i2 + 1

@@ -36,7 +36,6 @@ Public Class clsDriverInfo
     Private Function CalculateSpeeds() As Boolean
         Dim IsReplayPlaying = cGlobals.Telem.IsReplayPlaying.Value
         Dim ReplaySpeed = cGlobals.Telem.ReplayPlaySpeed.Value
-        Dim TotalRaceDistance As Single = cWeekendInfo.TrackLength
         ' Example: 10 updates per second gives 0.1 seconds per tick.
         Dim SecPerTick As Single = 1 / UpdatesPerSecond
         Dim TrackLenMY As Integer = cWeekendInfo.TrackLengthMY
@@ -79,11 +78,6 @@ Public Class clsDriverInfo
                 If IsReplayPlaying And ReplaySpeed <> 1 Then
                     CurDriver.EstimatedSpeedKMHorMPH = 0
                 Else
-
-                    Dim Denominator As Single = 1 / SecPerTick
-
-                    Dim Numerator As Single = CurDriver.DistTravelledThisTickMorY
-
 
                     ' Distance per tick scaled to per hour, then divided by 1000. Example: 5 in a
                     ' 0.1 second tick gives 3600 / 0.1 * 5 / 1000 = 180.
@@ -305,14 +299,6 @@ Public Class clsDriverInfo
     End Function
 
     Public Function GetLapColour(D As clsDriver) As Color
-        Dim carnum As Double, myCar As String
-
-
-        carnum = D.CarNumber
-
-        myCar = "12"
-
-        myCar = CDbl(myCar)
         ' Outside a race every car shows as on the same lap.
         If cSessionInfo.CurrentSession.Type <> SessionType.Race Then
             Return clr_SameLap
@@ -330,7 +316,7 @@ Public Class clsDriverInfo
     ''' Both enumerators walk colDrivers in collection order.
     ''' </summary>
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return CType(colDrivers.GetEnumerator(), IEnumerator)
+        Return colDrivers.GetEnumerator()
     End Function
 
     Private Function IEnumerable_GetEnumerator() As IEnumerator(Of clsDriver) Implements IEnumerable(Of clsDriver).GetEnumerator

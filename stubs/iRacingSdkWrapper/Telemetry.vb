@@ -60,7 +60,7 @@ End Class
 ''' <summary>
 ''' The raw values of one frame, by name.
 ''' </summary>
-Public Class Telemetry
+Public Class TelemetryInfo
 
     ''' <summary>
     ''' The value of that name, as a TelemetryValue.
@@ -68,11 +68,6 @@ Public Class Telemetry
     Public Function GetField(Name As String) As Object
         Return Me.GetType().GetField(Name).GetValue(Me)
     End Function
-
-End Class
-
-Public Class TelemetryInfo
-    Inherits Telemetry
 
     Public SessionNum As TelemetryValue(Of Integer)
     Public SessionState As TelemetryValue(Of SessionStates)
