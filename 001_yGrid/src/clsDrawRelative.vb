@@ -34,19 +34,19 @@ Public Class clsDrawRelative
             If list.Count = 0 Then Exit Sub
 
             ' Copied to an array so Array.Sort and Array.FindIndex can be used.
-            Dim list1(list.Count - 1) As clsDriver
+            Dim arrDrivers(list.Count - 1) As clsDriver
 
             For i As Integer = 0 To list.Count - 1
-                list1(i) = list(i)
+                arrDrivers(i) = list(i)
             Next
 
             ' After this sort, entries before the player's index go into CarsAhead and entries
             ' after it into CarsBehind.
-            Array.Sort(list1, New DriverComparer.clsDistFromPlayerComparer)
+            Array.Sort(arrDrivers, New DriverComparer.clsDistFromPlayerComparer)
 
             Dim predicate As New Predicate(Of clsDriver)(AddressOf DriverComparer.FindPlayerInArray)
-            Dim playerIndex As Integer = Array.FindIndex(list1, predicate)
-            Dim pRow As clsRow = CreateRelativeRow(list1(playerIndex))
+            Dim playerIndex As Integer = Array.FindIndex(arrDrivers, predicate)
+            Dim pRow As clsRow = CreateRelativeRow(arrDrivers(playerIndex))
 
             Dim CarsAhead As New clsCollection(Of clsRow), CarsBehind As New clsCollection(Of clsRow)
 
@@ -57,15 +57,15 @@ Public Class clsDrawRelative
             ' Takes at most three cars on each side, fewer when the player is near either end of
             ' the array.
             For n = playerIndex - 1 To 0 Step -1
-                Row = CreateRelativeRow(list1(n))
+                Row = CreateRelativeRow(arrDrivers(n))
                 CarsAhead.Add(Row)
 
                 i2 = i2 + 1
                 If i2 = 3 Then Exit For
             Next
             i2 = 0
-            For n = playerIndex + 1 To list1.Length - 1
-                Row = CreateRelativeRow(list1(n))
+            For n = playerIndex + 1 To arrDrivers.Length - 1
+                Row = CreateRelativeRow(arrDrivers(n))
                 CarsBehind.Add(Row)
                 i2 = i2 + 1
                 If i2 = 3 Then Exit For
@@ -165,11 +165,11 @@ Public Class clsDrawRelative
 
 
             If Not Driver.IsPlayer Then
-                Dim rawGapStr As Single = Driver.Gap
-                If rawGapStr = ("999") Then
+                Dim rawGap As Single = Driver.Gap
+                If rawGap = 999 Then
                     cellRaceGap.Text = "--"
                 Else
-                    cellRaceGap.Text = SecondsToMMSSm(rawGapStr)
+                    cellRaceGap.Text = SecondsToMMSSm(rawGap)
                 End If
 
             End If

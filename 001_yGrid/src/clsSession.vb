@@ -70,20 +70,20 @@ Public Class clsSession
 
         ' A failure in either results block is ignored, and the remaining fields are still parsed.
         Try
-            Dim arrPositions As String = cXML.ExtractBetweenTags(strYaml, "ResultsPositions:", "ResultsFastestLap:")
+            Dim strPositions As String = cXML.ExtractBetweenTags(strYaml, "ResultsPositions:", "ResultsFastestLap:")
             ' This runs before the SessionType line is read, so the qualifying places are set
             ' after the line loop, once Type is known.
-            ExtractPositions(arrPositions)
-            strYaml = Replace(strYaml, arrPositions, "")
+            ExtractPositions(strPositions)
+            strYaml = Replace(strYaml, strPositions, "")
         Catch ex As Exception
 
         End Try
 
         Try
             ' The block runs on through the results summary, which ExtractFastestLap also reads.
-            Dim arrFastestLap As String = cXML.ExtractBetweenTags(strYaml, "ResultsFastestLap:", vbLf & vbLf)
-            ExtractFastestLap(arrFastestLap)
-            strYaml = Replace(strYaml, arrFastestLap, "")
+            Dim strFastestLap As String = cXML.ExtractBetweenTags(strYaml, "ResultsFastestLap:", vbLf & vbLf)
+            ExtractFastestLap(strFastestLap)
+            strYaml = Replace(strYaml, strFastestLap, "")
         Catch ex As Exception
 
         End Try
