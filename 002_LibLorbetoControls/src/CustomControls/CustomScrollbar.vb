@@ -71,8 +71,8 @@ Public Class CustomScrollbar
         Get
             Return moLargeChange
         End Get
-        Set(small As Integer)
-            moLargeChange = small
+        Set(value As Integer)
+            moLargeChange = value
             Invalidate()
         End Set
     End Property
@@ -82,8 +82,8 @@ Public Class CustomScrollbar
         Get
             Return moSmallChange
         End Get
-        Set(small As Integer)
-            moSmallChange = small
+        Set(value As Integer)
+            moSmallChange = value
             Invalidate()
         End Set
     End Property
@@ -93,8 +93,8 @@ Public Class CustomScrollbar
         Get
             Return moMinimum
         End Get
-        Set(small As Integer)
-            moMinimum = small
+        Set(value As Integer)
+            moMinimum = value
             Invalidate()
         End Set
     End Property
@@ -104,8 +104,8 @@ Public Class CustomScrollbar
         Get
             Return moMaximum
         End Get
-        Set(small As Integer)
-            moMaximum = small
+        Set(value As Integer)
+            moMaximum = value
             Invalidate()
         End Set
     End Property

@@ -122,10 +122,10 @@ Public Class CustomScrollbarH
         Get
             Return moLargeChange
         End Get
-        Set(small As Integer)
+        Set(value As Integer)
             ' LargeChange feeds both the thumb width and the real range, so changing it moves
             ' where the highest Value lands.
-            moLargeChange = small
+            moLargeChange = value
             Invalidate()
         End Set
     End Property
@@ -139,8 +139,8 @@ Public Class CustomScrollbarH
         Get
             Return moSmallChange
         End Get
-        Set(small As Integer)
-            moSmallChange = small
+        Set(value As Integer)
+            moSmallChange = value
             Invalidate()
         End Set
     End Property
@@ -154,9 +154,9 @@ Public Class CustomScrollbarH
         Get
             Return moMinimum
         End Get
-        Set(small As Integer)
-            moMinimum = small
-            UserMin = small
+        Set(value As Integer)
+            moMinimum = value
+            UserMin = value
             Invalidate()
         End Set
     End Property
@@ -170,11 +170,11 @@ Public Class CustomScrollbarH
         Get
             Return moMaximum
         End Get
-        Set(small As Integer)
+        Set(value As Integer)
             ' Changes the real range and thumb width, but Value and the stored thumb offset are
             ' only recomputed on the next Value assignment or scroll.
-            moMaximum = small
-            UserMax = small
+            moMaximum = value
+            UserMax = value
             Invalidate()
         End Set
     End Property
@@ -410,23 +410,23 @@ Public Class CustomScrollbarH
 
         ' Each of the two spans gets half the room left after the caps and middle, e.g. (56 - (10
         ' + 10 + 10)) / 2 = 13 with 10-pixel pieces.
-        Dim porttionLength As Integer = ((CalcThumbWidth()) - (ThumbMiddleImage.Width + ThumbLeftImage.Width + ThumbRightImage.Width)) / 2
+        Dim portionLength As Integer = ((CalcThumbWidth()) - (ThumbMiddleImage.Width + ThumbLeftImage.Width + ThumbRightImage.Width)) / 2
 
         Dim cTotal As Integer = moThumbLeft + LeftArrowImage.Width
         e.Graphics.DrawImage(ThumbLeftImage, New Rectangle(cTotal, 1, ThumbLeftImage.Width, Me.Height - 2))
         cTotal += ThumbLeftImage.Width
 
-        Dim rchunk As Rectangle = New Rectangle(cTotal, 1, porttionLength, Me.Height - 2)
-        e.Graphics.DrawImage(ThumbLeftSpanImage, cTotal, 1, porttionLength * 2, Me.Height - 2)
-        cTotal += porttionLength
+        Dim rchunk As Rectangle = New Rectangle(cTotal, 1, portionLength, Me.Height - 2)
+        e.Graphics.DrawImage(ThumbLeftSpanImage, cTotal, 1, portionLength * 2, Me.Height - 2)
+        cTotal += portionLength
 
         e.Graphics.DrawImage(ThumbMiddleImage, New Rectangle(cTotal, 1, ThumbMiddleImage.Width, Me.Height - 2))
         cTotal += ThumbMiddleImage.Width
 
-        rchunk = New Rectangle(cTotal, 1, porttionLength, Me.Height - 2)
+        rchunk = New Rectangle(cTotal, 1, portionLength, Me.Height - 2)
         e.Graphics.DrawImage(ThumbRightSpanImage, rchunk)
 
-        cTotal += porttionLength
+        cTotal += portionLength
 
         e.Graphics.DrawImage(ThumbRightImage, New Rectangle(cTotal, 1, ThumbRightImage.Width, Me.Height - 2))
     End Sub
@@ -575,8 +575,8 @@ Public Class CustomScrollbarH
             DebugPrint()
 
             Dim nThumbPct As Single = CSng(moThumbLeft) / CSng(pixelRange)
-            Dim Similargeabra As Single = CSng(nThumbPct * nRealRange)
-            moValue = Similargeabra
+            Dim NewValue As Single = nThumbPct * nRealRange
+            moValue = NewValue
             Application.DoEvents()
             Invalidate()
         End If
