@@ -393,7 +393,7 @@ Public Class RichTextBoxUndo
                             'either reset the typing flag, or ignore it
                             'based on wether it changes the text
 
-                            Dim isAddOhChangeOperation As Boolean = False
+                            Dim isNoChangeOperation As Boolean = False
 
                             ' Ctrl combinations other than V and X open no typing item. Ctrl+V and
                             ' Ctrl+X are handled like typed text.
@@ -406,7 +406,7 @@ Public Class RichTextBoxUndo
                                     Case Else
                                         'assume that a control-something will
                                         'do a change that can't be undone
-                                        isAddOhChangeOperation = True
+                                        isNoChangeOperation = True
                                 End Select
 
                             ElseIf MyComputer.Keyboard.ShiftKeyDown Then
@@ -418,7 +418,7 @@ Public Class RichTextBoxUndo
                                 'probably nothing...
                             End If
 
-                            If Not isAddOhChangeOperation Then
+                            If Not isNoChangeOperation Then
                                 'Otherwise, then check to see if we should
                                 'reset the typing flags and treat it as anew
                                 'sequence of keystrokes

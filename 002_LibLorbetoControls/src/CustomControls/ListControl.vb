@@ -1086,10 +1086,6 @@ Namespace CustomControls
 
                 If UseHeaderRow Then StartY = HeaderHeight() + 1
 
-                ' The body bitmap is drawn just below the header. BitmapY records that offset for
-                ' RowIndexAt.
-                Dim StartX As Integer = StartY
-
                 Dim StartXScrollBar As Integer = 0
 
                 If B.Width > PicDisplay.Width Then
@@ -1117,9 +1113,11 @@ Namespace CustomControls
                 ' GetSplitterLoc) so that clicks line up with the scrolled drawing.
                 CanvasXLoc = StartXScrollBar
 
-                G.DrawImage(B, CanvasXLoc, StartX)
+                ' The body bitmap is drawn just below the header. BitmapY records that offset for
+                ' RowIndexAt.
+                G.DrawImage(B, CanvasXLoc, StartY)
 
-                BitmapY = StartX
+                BitmapY = StartY
 
                 'Draw Header
 
@@ -1918,7 +1916,7 @@ Namespace CustomControls
 
             End If
 
-            Dim Y As Integer = -1
+            Dim SplitterIndex As Integer = -1
 
             'Get splitter location from stored column data
             Dim Col As Integer = ColIndexAt(MouseLoc.X)
@@ -1936,7 +1934,7 @@ Namespace CustomControls
                     ' the edges are at 62 and 154, so X from 59 to 65 hits splitter 0.
                     If MouseLoc.X >= MyX - 3 And MouseLoc.X <= (MyX + 3) Then
 
-                        Y = i
+                        SplitterIndex = i
 
                         Exit For
 
@@ -1946,7 +1944,7 @@ Namespace CustomControls
 
             End If
 
-            Return Y
+            Return SplitterIndex
 
         End Function
 
@@ -2346,7 +2344,7 @@ Namespace CustomControls
                     CustomScrollbar1.Value += CustomScrollbar1.LargeChange
 
                 End If
-            Catch LException As Exception
+            Catch ex As Exception
             End Try
             RedrawBody()
         End Sub
@@ -2476,7 +2474,7 @@ Namespace CustomControls
                     If Not LGridRowAt < 0 Then RaiseEvent MouseDoubleclick(GridRows(LGridRowAt), e)
                 End If
 
-            Catch LException As Exception
+            Catch ex As Exception
 
             End Try
 
