@@ -1194,17 +1194,17 @@ Namespace CustomControls
                 Dim GridFGBrush As New SolidBrush(DrawRowFG)
                 Dim BarBGBrush As New SolidBrush(DrawRowBG)
 
-                Dim ColWidthHighlight As New SolidBrush(Color.FromArgb(100, DrawRowBG))
+                Dim RowLeft1 As New SolidBrush(Color.FromArgb(100, DrawRowBG))
 
-                Dim MoveLeft2 As New SolidBrush(Color.FromArgb(170, DrawRowBG))
+                Dim RowLeft2 As New SolidBrush(Color.FromArgb(170, DrawRowBG))
 
-                Dim MoveRight As New SolidBrush(Color.FromArgb(230, DrawRowBG))
+                Dim RowRightBrush As New SolidBrush(Color.FromArgb(230, DrawRowBG))
 
                 Dim FGBrush As New SolidBrush(DrawRowFG)
 
-                Dim colLeft1 As SolidBrush = ColWidthHighlight
-                Dim colLeft2 As SolidBrush = MoveLeft2
-                Dim colRightBrush As SolidBrush = MoveRight
+                Dim colLeft1 As SolidBrush = RowLeft1
+                Dim colLeft2 As SolidBrush = RowLeft2
+                Dim colRightBrush As SolidBrush = RowRightBrush
 
                 Dim DashPen As New Pen(mvarFocusColor, 1)
 
@@ -1292,9 +1292,9 @@ Namespace CustomControls
                                 'Fill with Grid default
 
                                 G.FillRectangle(BodyBGBrush, CSng(MoveX - WidthPadding / 2), StartY, CSng(B.Width - (MoveX + WidthPadding / 2)), MyFont.Height + 2)
-                                colLeft1 = ColWidthHighlight
-                                colLeft2 = MoveLeft2
-                                colRightBrush = MoveRight
+                                colLeft1 = RowLeft1
+                                colLeft2 = RowLeft2
+                                colRightBrush = RowRightBrush
 
 
                             End If
